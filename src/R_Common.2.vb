@@ -44,6 +44,14 @@ Public Enum eCulture
 End Enum
 
 ''' <summary>
+''' The base of every DTO that R_ICommonServicebase(Of E) carries.
+''' </summary>
+<Serializable()>
+Public Class R_DTOBase
+
+End Class
+
+''' <summary>
 ''' Each closed type E, which must derive from R_DTOBase, gives its own get, save and delete
 ''' contract. Every operation may fault with R_ServiceExceptions.
 ''' </summary>

@@ -345,6 +345,50 @@ Public Class R_ErrorDetail
 End Class
 
 ''' <summary>
+''' This is a serializable, read-only error: a number, a description and its details. It travels
+''' inside R_ServiceExceptions, so its fields are written whole by DataContractSerializer.
+''' </summary>
+<Serializable()> _
+Public Class R_Error
+    Private lcErrNo As String
+    Private lcErrDescp As String
+    Private loErrorDetails As List(Of R_ErrorDetail)
+
+    Public ReadOnly Property ErrNo() As String
+        Get
+            Return lcErrNo
+        End Get
+    End Property
+    Public ReadOnly Property ErrDescp() As String
+        Get
+            Return lcErrDescp
+        End Get
+    End Property
+    ''' <summary>
+    ''' Never Nothing, so details can be added to it.
+    ''' </summary>
+    Public ReadOnly Property ErrorDetails() As List(Of R_ErrorDetail)
+        Get
+            Return loErrorDetails
+        End Get
+    End Property
+    Public ReadOnly Property HasErrorDetail() As Boolean
+        Get
+            Return loErrorDetails.Count > 0
+        End Get
+    End Property
+
+    Public Sub New(ByVal pcErrNo As String, ByVal pcErrDescp As String)
+        Me.New(pcErrNo, pcErrDescp, Nothing)
+    End Sub
+    Public Sub New(ByVal pcErrNo As String, ByVal pcErrDescp As String, ByVal poErrorDetails As List(Of R_ErrorDetail))
+        lcErrNo = pcErrNo
+        lcErrDescp = pcErrDescp
+        loErrorDetails = If(poErrorDetails, New List(Of R_ErrorDetail))
+    End Sub
+End Class
+
+''' <summary>
 ''' This collects errors from any source into one list and throws them as one exception, or as a WCF
 ''' or SOAP fault.
 ''' </summary>
@@ -421,10 +465,10 @@ Public Class R_Exception
             loSoapEx = poException
             Dim loList As New List(Of R_Error)
 
-            ' This reads back the format built by ConvertAndThrowToSOAPExceptionIfErrors. Each "@"
-            ' segment becomes one R_Error: its first "|" part is the error and the later parts are
-            ' its details.
-            lcErrors = loSoapEx.Message.Split("@".ToCharArray)
+            ' This reads back the format built by ConvertAndThrowToSOAPExceptionIfErrors. Each
+            ' non-empty "@" segment becomes one R_Error, so "@@" between errors adds none: its
+            ' first "|" part is the error and the later parts are its details.
+            lcErrors = loSoapEx.Message.Split("@".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
             For Each lcErrorLine As String In lcErrors
                 lcErrorSingle = lcErrorLine.Split("|".ToCharArray)
                 lnCounter = 1

@@ -30,7 +30,7 @@ Public Class R_ImageResizer
         Catch ex As Exception
             loEx.Add(ex)
         End Try
-
+        loEx.ThrowExceptionIfErrors()
     End Sub
 
     Public Shared Sub R_SingleImageResize(pcSourceImagePath As String, pcTargetImagePath As String, piMaxImageSize As Int64)

@@ -9,3 +9,11 @@ Public Class R_SecurityPolicyParameterDTO
     Public Property cSecurityAndAccountPolicy As String
 
 End Class
+
+''' <summary>
+''' The security policy that IR_SecurityPolicyService takes and returns.
+''' </summary>
+<Serializable()>
+Public Class R_SecurityPolicyDTO
+
+End Class

@@ -75,7 +75,7 @@ Public Class R_Text
         Dim loHeaderFileHelper As FixedLengthClassBuilder = Nothing
         Dim loDetailFileHelper As FixedLengthClassBuilder = Nothing
         Dim loMasterDetailHelper As MasterDetailEngine = Nothing
-        Dim laMaterDetailItems As MasterDetails()
+        Dim laMaterDetailItems As MasterDetails(Of Object, Object)()
 
         Dim loResult As New Dictionary(Of H, List(Of D))
         Dim loCommonSelector As CommonSelector = CommonSelector.MasterIfBegins
@@ -215,7 +215,7 @@ Public Class R_Text
         Dim loHeaderFileHelper As DelimitedClassBuilder = Nothing
         Dim loDetailFileHelper As DelimitedClassBuilder = Nothing
         Dim loMasterDetailHelper As MasterDetailEngine = Nothing
-        Dim laMaterDetailItems As MasterDetails()
+        Dim laMaterDetailItems As MasterDetails(Of Object, Object)()
 
         Dim loResult As New Dictionary(Of H, List(Of D))
         Dim loCommonSelector As CommonSelector = CommonSelector.MasterIfBegins
@@ -346,7 +346,7 @@ Public Class R_Text
         Dim loHeaderFileHelper As FixedLengthClassBuilder = Nothing
         Dim loDetailFileHelper As FixedLengthClassBuilder = Nothing
         Dim loMasterDetailHelper As MasterDetailEngine = Nothing
-        Dim laMaterDetailItems As MasterDetails()
+        Dim laMaterDetailItems As MasterDetails(Of Object, Object)()
         Dim loCommonSelector As CommonSelector = CommonSelector.MasterIfBegins
 
         Try
@@ -492,7 +492,7 @@ Public Class R_Text
         Dim loHeaderFileHelper As DelimitedClassBuilder = Nothing
         Dim loDetailFileHelper As DelimitedClassBuilder = Nothing
         Dim loMasterDetailHelper As MasterDetailEngine = Nothing
-        Dim laMaterDetailItems As MasterDetails()
+        Dim laMaterDetailItems As MasterDetails(Of Object, Object)()
         Dim loCommonSelector As CommonSelector = CommonSelector.MasterIfBegins
 
         Try

@@ -149,7 +149,7 @@ Public Class R_Utility
     End Function
 
     Public Shared Function R_GetStreamingContext() As Dictionary(Of String, Object)
-        Return R_Common.R_Context.R_GetContext()
+        Return R_Common.R_Context.R_GetStreamingContext()
     End Function
 
     Public Shared Sub R_SetContext(ByVal poData As Dictionary(Of String, Object))
@@ -601,7 +601,7 @@ Public Class R_Utility
 
         Try
             Dim ppoSaltKey() As Byte = {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8}
-            Dim loKDF As New System.Security.Cryptography.Rfc2898DeriveBytes(pcKey, ppoSaltKey)
+            Dim loKDF As New System.Security.Cryptography.Rfc2898DeriveBytes(pcKey.Trim, ppoSaltKey)
             Dim lnKey() As Byte = loKDF.GetBytes(32) 'use 16 bytes for 128 bit, 32 bytes for 256 bit
 
             Dim loCrypt As New R_Common.Encryption.Symmetric(R_Common.Encryption.Symmetric.Provider.Rijndael, True)
