@@ -1,12 +1,12 @@
-''' <summary>
-''' Reads the delimited file named on the command line (a header line, then Code,Qty lines) and
-''' prints a line per record; on an R_Exception prints each error and exits with 1.
-''' </summary>
 Public Class Record
     Public Property Code As String
     Public Property Qty As Integer
 End Class
 
+''' <summary>
+''' Reads the delimited file named on the command line (a header line, then Code,Qty lines) and
+''' prints a line per record; on an R_Exception prints each error and exits with 1.
+''' </summary>
 Module Program
     Function Main(pcArgs As String()) As Integer
         Dim loFields As New List(Of R_DelimiterFieldParameter) From {
