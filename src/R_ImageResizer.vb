@@ -86,6 +86,7 @@ Public Class R_ImageResizer
         Dim liSize As Int64 = 0
         Dim liRandomThreshold As Int64 = 0
         Dim loEnc As System.Drawing.Imaging.EncoderParameters
+        Dim loScaled As Image = Nothing
 
         Dim loEx As New R_Exception
 
@@ -106,10 +107,18 @@ Public Class R_ImageResizer
                 loEnc.Param(0) = New EncoderParameter(System.Drawing.Imaging.Encoder.Quality, CLng(piQuality))
                 jgpEncoder = GetEncoderInfo("image/jpeg")
                 poPhoto.Save(loResult, jgpEncoder, loEnc)
+                loEnc.Dispose()
                 liSize = loResult.Length
-                ' The image dimensions never change. Only the JPEG quality drops by one per pass
-                ' until the encoded size fits the limit.
-                piQuality = piQuality - 1
+                ' The JPEG quality drops by one per pass until the encoded size fits the limit.
+                ' Once it is zero, each pass shrinks the image to nine tenths of its width and
+                ' height instead.
+                If piQuality > 0 Then
+                    piQuality = piQuality - 1
+                Else
+                    poPhoto = New Bitmap(poPhoto, poPhoto.Width * 9 \ 10, poPhoto.Height * 9 \ 10)
+                    If loScaled IsNot Nothing Then loScaled.Dispose()
+                    loScaled = poPhoto
+                End If
 
             Loop While liSize > piMaxImageSize
 
@@ -120,6 +129,7 @@ Public Class R_ImageResizer
         Catch ex As Exception
             loEx.Add(ex)
         End Try
+        If loScaled IsNot Nothing Then loScaled.Dispose()
 
         loEx.ThrowExceptionIfErrors()
 

@@ -28,6 +28,10 @@ Public Class ImageTests
             Assert.Equal(ImageFormat.Jpeg.Guid, loImage.RawFormat.Guid)
         End Using
 
+        Dim lcHuge As String = _Image("huge.bmp", 300)
+        Assert.True(Task.Run(Sub() R_ImageResizer.R_SingleImageResize(lcHuge, lcTarget, 2)).Wait(TimeSpan.FromMinutes(1)))
+        Assert.InRange(New FileInfo(lcTarget).Length, 1, 2 * 1024)
+
         R_ImageResizer.R_SingleImageResize(_Image("small.bmp", 10), Path.Combine(_Folder, "small.jpg"), 60)
         Assert.False(File.Exists(Path.Combine(_Folder, "small.jpg")))
         Assert.Equal("Image file not found", Assert.Throws(Of R_Exception)(Sub() R_ImageResizer.R_SingleImageResize(Path.Combine(_Folder, "none.bmp"), lcTarget, 60)).ErrorList.Single.ErrDescp)
