@@ -209,7 +209,7 @@ Public Class R_Excel
                 loExcelCommand = New OleDbCommand(sb.ToString, loExcelConnection)
                 loExcelCommand.ExecuteNonQuery()
 
-                loExcelDataAdapter = New OleDbDataAdapter(String.Format(_excelSelect, dt.TableName), loExcelConnection)
+                loExcelDataAdapter = New OleDbDataAdapter(String.Format(_excelSelect, lcTableName), loExcelConnection)
                 loExcelCommandBuilder = New OleDbCommandBuilder(loExcelDataAdapter)
                 loExcelCommandBuilder.QuotePrefix = "["
                 loExcelCommandBuilder.QuoteSuffix = "]"
@@ -217,9 +217,10 @@ Public Class R_Excel
                 Try
                     loExcelDataAdapter.InsertCommand = loExcelCommandBuilder.GetInsertCommand()
                     ' Update inserts only rows in the Added state. Insert errors for one table are
-                    ' ignored, and the loop goes on to the next table.
+                    ' collected, and the loop goes on to the next table.
                     loExcelDataAdapter.Update(poDataSet, dt.TableName)
                 Catch ex As Exception
+                    loException.Add(ex)
                 End Try
             Next
         Catch ex As Exception
