@@ -488,7 +488,7 @@ Public Class R_Utility
                 Dim lcColumnsName As List(Of String) = (From col As DataColumn In poRows(0).Table.Columns.Cast(Of DataColumn)()).Select(Function(c) c.ColumnName).ToList()
                 Dim loTgtProperties As Reflection.PropertyInfo() = GetType(T).GetProperties()
 
-                loTgtList = poRows.AsParallel.Select(Function(loRow As DataRow)
+                loTgtList = poRows.AsParallel.AsOrdered.Select(Function(loRow As DataRow)
                                                          Dim loTgtItem As T = Activator.CreateInstance(Of T)()
                                                          For Each TgtProperty As Reflection.PropertyInfo In loTgtProperties.Where(Function(x) lcColumnsName.Contains(x.Name) AndAlso loRow(x.Name) IsNot DBNull.Value)
                                                              TgtProperty.SetValue(loTgtItem, loRow(TgtProperty.Name), Nothing)
