@@ -116,15 +116,13 @@ Public Class R_WCFUtility
         Dim lcBindingName As String = _RegularBindingConfigName
         ' SingleOrDefault throws InvalidOperationException if more than one attribute is found,
         ' inherited ones included.
-        Dim loBindingAtribute = DirectCast(poType.GetCustomAttributes(GetType(R_BindingModeAttribute), True).SingleOrDefault(), R_BindingModeAttribute)
-        If (loBindingAtribute IsNot Nothing) Then
-            Select Case loBindingAtribute.BindingMode
+        Dim loBindingAttribute = DirectCast(poType.GetCustomAttributes(GetType(R_BindingModeAttribute), True).SingleOrDefault(), R_BindingModeAttribute)
+        If (loBindingAttribute IsNot Nothing) Then
+            Select Case loBindingAttribute.BindingMode
                 Case eBindingMode.Regular
                     lcBindingName = _RegularBindingConfigName
-                    Exit Select
                 Case eBindingMode.Streaming
                     lcBindingName = _StreamingBindingConfigName
-                    Exit Select
             End Select
         End If
         ' The name refers to a basicHttpBinding entry in the configuration file. It falls back to
