@@ -48,15 +48,13 @@ Public Class R_ImageResizer
                 Directory.CreateDirectory(System.IO.Path.GetDirectoryName(pcTargetImagePath))
             End If
 
-            Dim lcFileNameNoExt As String = System.IO.Path.GetFileNameWithoutExtension(pcSourceImagePath)
-
-            Dim lofilInfo As New IO.FileInfo(pcSourceImagePath)
+            Dim loFileInfo As New IO.FileInfo(pcSourceImagePath)
             Dim liQuality As Int32 = 0
             ' The starting JPEG quality depends on the source file size. Under 1,024,000 bytes it
             ' starts at 75, under 2,048,000 bytes at 45, and otherwise at 15.
-            If (lofilInfo.Length < 1024000) Then
+            If (loFileInfo.Length < 1024000) Then
                 liQuality = 75
-            ElseIf (lofilInfo.Length < (1024000 * 2)) Then
+            ElseIf (loFileInfo.Length < (1024000 * 2)) Then
                 liQuality = 45
             Else
                 liQuality = 15
@@ -64,11 +62,11 @@ Public Class R_ImageResizer
 
             ' Only sources larger than the limit are written. A file already within the limit
             ' produces no target file.
-            If (lofilInfo.Length > piMaxImageSize) Then
+            If (loFileInfo.Length > piMaxImageSize) Then
                 Using img = Image.FromFile(pcSourceImagePath)
                     Using loMem As MemoryStream = DownscaleImage(img, piMaxImageSize, liQuality)
-                        Using lofil = File.Create(pcTargetImagePath)
-                            loMem.CopyTo(lofil)
+                        Using loTargetFile = File.Create(pcTargetImagePath)
+                            loMem.CopyTo(loTargetFile)
                         End Using
                     End Using
                 End Using
@@ -84,7 +82,6 @@ Public Class R_ImageResizer
     Private Shared Function DownscaleImage(poPhoto As Image, piMaxImageSize As Int64, piQuality As Int32) As MemoryStream
         Dim loResult As MemoryStream = Nothing
         Dim liSize As Int64 = 0
-        Dim liRandomThreshold As Int64 = 0
         Dim loEnc As System.Drawing.Imaging.EncoderParameters
         Dim loScaled As Image = Nothing
 
@@ -92,7 +89,7 @@ Public Class R_ImageResizer
 
         Try
             loResult = New MemoryStream()
-            Dim jgpEncoder As ImageCodecInfo
+            Dim loJpegEncoder As ImageCodecInfo
 
             'just in case picture did exceed the normal max picture size
 
@@ -105,8 +102,8 @@ Public Class R_ImageResizer
                 loEnc = New EncoderParameters(1)
                 ' Save the bitmap as a JPEG file with quality level
                 loEnc.Param(0) = New EncoderParameter(System.Drawing.Imaging.Encoder.Quality, CLng(piQuality))
-                jgpEncoder = GetEncoderInfo("image/jpeg")
-                poPhoto.Save(loResult, jgpEncoder, loEnc)
+                loJpegEncoder = GetEncoderInfo("image/jpeg")
+                poPhoto.Save(loResult, loJpegEncoder, loEnc)
                 loEnc.Dispose()
                 liSize = loResult.Length
                 ' The JPEG quality drops by one per pass until the encoded size fits the limit.
