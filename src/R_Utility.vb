@@ -170,7 +170,6 @@ Public Class R_Utility
 #End Region
 #Region "GetMessage Related"
     Public Shared Function R_GetMessage(ByVal pcDllname As String, ByVal pcMsgId As String, Optional ByVal poCulture As System.Globalization.CultureInfo = Nothing, Optional ByVal pcResourceName As String = "") As String
-        Dim lcRtn As String
         Dim lcMessage As String = ""
 
         Try
@@ -201,7 +200,7 @@ Public Class R_Utility
                 If R_Context._GetInternalContext() Is Nothing Then
                     loCult = Threading.Thread.CurrentThread.CurrentUICulture
                 Else
-                    loCult = New Globalization.CultureInfo(R_Context._GetInternalContext("CULTURE").ToString)
+                    loCult = New Globalization.CultureInfo(R_Context._GetInternalContext(R_InternalContextVarEnumerator.CULTURE).ToString)
                 End If
             End If
 
@@ -212,8 +211,7 @@ Public Class R_Utility
             lcMessage = "[" & pcMsgId.Trim & "] - " & ex.Message
         End Try
 
-        lcRtn = lcMessage
-        Return lcRtn
+        Return lcMessage
     End Function
     Public Shared Function R_GetMessage(ByVal poRefType As System.Type, ByVal pcMsgId As String, Optional ByVal poCulture As System.Globalization.CultureInfo = Nothing, Optional ByVal pcResourceName As String = "") As String
         Dim lcResult As String = ""
@@ -238,7 +236,7 @@ Public Class R_Utility
                 If R_Context._GetInternalContext() Is Nothing Then
                     loCult = Threading.Thread.CurrentThread.CurrentUICulture
                 Else
-                    loCult = New Globalization.CultureInfo(R_Context._GetInternalContext("CULTURE").ToString)
+                    loCult = New Globalization.CultureInfo(R_Context._GetInternalContext(R_InternalContextVarEnumerator.CULTURE).ToString)
                 End If
             End If
 
@@ -392,8 +390,6 @@ Public Class R_Utility
         Dim loTgt As T
         Dim loType As Type = poPar.GetType()
         Dim loProperties As ComponentModel.PropertyDescriptorCollection = TypeDescriptor.GetProperties(loType)
-        loTgt = GetDefault(Of T)()
-
         loTgt = Activator.CreateInstance(Of T)()
         For Each loProp As PropertyDescriptor In loProperties
             Try
@@ -418,8 +414,6 @@ Public Class R_Utility
         Dim loTgt As T
         Dim loType As Type = GetType(F)
         Dim loProperties As ComponentModel.PropertyDescriptorCollection = TypeDescriptor.GetProperties(loType)
-        loTgt = GetDefault(Of T)()
-
         loTgt = Activator.CreateInstance(Of T)()
         For Each loProp As PropertyDescriptor In loProperties
             Try
@@ -437,8 +431,6 @@ Public Class R_Utility
         Dim loTgt As T
         Dim loType As Type = GetType(F)
         Dim loProperties As ComponentModel.PropertyDescriptorCollection = TypeDescriptor.GetProperties(loType)
-        loTgt = GetDefault(Of T)()
-
         loTgt = Activator.CreateInstance(Of T)()
         For Each loProp As PropertyDescriptor In loProperties
             Try
@@ -525,58 +517,52 @@ Public Class R_Utility
 #End Region
 #Region "Combine Array Of Byte"
     Public Shared Function R_CombineArray(ByVal poByteArray1() As Byte, ByVal poByteArray2() As Byte) As Byte()
-        Dim pnResult() As Byte
-
         If poByteArray1 Is Nothing Then
-            pnResult = poByteArray2
-            Return pnResult
+            Return poByteArray2
         End If
 
-        pnResult = poByteArray1.Concat(poByteArray2).ToArray
-        Return pnResult
+        Return poByteArray1.Concat(poByteArray2).ToArray
     End Function
 #End Region
 #Region "Get Serialized Object into chunk of @Byte"
     Public Shared Function R_GetChunkData(Of T)(ByVal poList As List(Of T), ByVal piChunkSize As Integer) As IList(Of Byte())
-        Dim llRtn As New List(Of Byte())
+        Dim loResult As New List(Of Byte())
         Dim lnData As Byte()
 
         If Not poList Is Nothing Then
             lnData = R_Utility.Serialize(poList)
-            For Each llnBuffer As Byte() In lnData.Slices(piChunkSize, False)
-                llRtn.Add(llnBuffer)
+            For Each lnBuffer As Byte() In lnData.Slices(piChunkSize, False)
+                loResult.Add(lnBuffer)
             Next
         End If
-        Return llRtn
+        Return loResult
     End Function
 #End Region
 #Region "Combine chunk of byte into array off @Byte"
     Public Shared Function R_CombineData(Of T)(ByVal poByte As IEnumerable(Of Byte())) As IList(Of T)
-        Dim llRtn As IList(Of T)
-        Dim llBytes As New List(Of Byte())
-        Dim llList As New List(Of T)
+        Dim loBytes As New List(Of Byte())
+        Dim loList As New List(Of T)
         Dim loErr As New R_Exception
 
         Try
-            For Each llByte In poByte
-                If llByte IsNot Nothing Then
-                    llBytes.Add(llByte)
+            For Each lnByte In poByte
+                If lnByte IsNot Nothing Then
+                    loBytes.Add(lnByte)
                 Else
                     Exit For
                 End If
             Next
 
-            If llBytes.Count > 0 Then
-                llList = Deserialize(llBytes.SelectMany(Function(x) x).ToArray)
+            If loBytes.Count > 0 Then
+                loList = Deserialize(loBytes.SelectMany(Function(x) x).ToArray)
             End If
         Catch ex As Exception
             loErr.Add(ex)
         End Try
 
         loErr.ThrowExceptionIfErrors()
-        llRtn = llList
 
-        Return llRtn
+        Return loList
     End Function
 
 #End Region
@@ -600,8 +586,8 @@ Public Class R_Utility
         Dim lcEncryptedData As String = ""
 
         Try
-            Dim ppoSaltKey() As Byte = {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8}
-            Dim loKDF As New System.Security.Cryptography.Rfc2898DeriveBytes(pcKey.Trim, ppoSaltKey)
+            Dim lnSaltKey() As Byte = {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8}
+            Dim loKDF As New System.Security.Cryptography.Rfc2898DeriveBytes(pcKey.Trim, lnSaltKey)
             Dim lnKey() As Byte = loKDF.GetBytes(32) 'use 16 bytes for 128 bit, 32 bytes for 256 bit
 
             Dim loCrypt As New R_Common.Encryption.Symmetric(R_Common.Encryption.Symmetric.Provider.Rijndael, True)
@@ -619,8 +605,8 @@ Public Class R_Utility
         Dim lcDecryptedData As String = ""
 
         Try
-            Dim ppoSaltKey() As Byte = {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8}
-            Dim loKDF As New System.Security.Cryptography.Rfc2898DeriveBytes(pcKey.Trim, ppoSaltKey)
+            Dim lnSaltKey() As Byte = {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8}
+            Dim loKDF As New System.Security.Cryptography.Rfc2898DeriveBytes(pcKey.Trim, lnSaltKey)
             Dim lnKey() As Byte = loKDF.GetBytes(32)
 
             Dim loCrypt As New R_Common.Encryption.Symmetric(R_Common.Encryption.Symmetric.Provider.[Rijndael], True)
@@ -707,7 +693,6 @@ Public Class R_Utility
             loRtn = Nothing
         Finally
             loObjectReader = Nothing
-            loObjectReader = Nothing
         End Try
 
         Return loRtn
@@ -722,7 +707,6 @@ Public Class R_Utility
         Catch ex As Exception
             loRtn = Nothing
         Finally
-            loObjectReader = Nothing
             loObjectReader = Nothing
         End Try
 
