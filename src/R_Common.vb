@@ -93,7 +93,7 @@ Public Class R_Excel
                 ' Only schema entries containing "$" are treated as sheets. A null pcTableNames
                 ' reads every sheet; otherwise names match ignoring case.
                 If dr(_tableName).ToString().Contains("$") AndAlso _
-                   ((pcTableNames IsNot Nothing AndAlso (pcTableNames IsNot Nothing AndAlso pcTableNames.Where(Function(x) x.Equals(lcTableName, StringComparison.InvariantCultureIgnoreCase)).Count > 0)) OrElse pcTableNames Is Nothing) Then
+                   ((pcTableNames IsNot Nothing AndAlso pcTableNames.Where(Function(x) x.Equals(lcTableName, StringComparison.InvariantCultureIgnoreCase)).Count > 0) OrElse pcTableNames Is Nothing) Then
                     ' The range is appended to the provider sheet name. Example: "Sheet1$" with
                     ' "A1:C10" gives "Sheet1$A1:C10".
                     loExcelDataAdapter = New OleDbDataAdapter(dr(_tableName).ToString() + pcRange.Trim(), loExcelConnection)
@@ -172,7 +172,7 @@ Public Class R_Excel
             GC.Collect()
 
             If Environment.Is64BitProcess = True Then
-                lcConnStr = String.Format(_excelWriteConnectionString32, pcFileName)
+                lcConnStr = String.Format(_excelWriteConnectionString64, pcFileName)
             Else
                 lcConnStr = String.Format(_excelWriteConnectionString32, pcFileName)
             End If
@@ -545,13 +545,13 @@ Public Class R_Exception
     End Sub
 
     Public Sub ConvertAndThrowToServiceExceptionIfErrors()
-        Dim lo_exception As R_ServiceExceptions
+        Dim loServiceExceptions As R_ServiceExceptions
         If loErrors.Count > 0 Then
-            lo_exception = New R_ServiceExceptions
-            lo_exception.Add(Me)
+            loServiceExceptions = New R_ServiceExceptions
+            loServiceExceptions.Add(Me)
             ' The fault reason is empty. The errors travel in the R_ServiceExceptions detail, and
             ' R_Exception.Add unwraps that detail again.
-            Throw New FaultException(Of R_ServiceExceptions)(lo_exception, "")
+            Throw New FaultException(Of R_ServiceExceptions)(loServiceExceptions, "")
         End If
     End Sub
 
