@@ -75,7 +75,7 @@ Public Class R_Text
         Dim loHeaderFileHelper As FixedLengthClassBuilder = Nothing
         Dim loDetailFileHelper As FixedLengthClassBuilder = Nothing
         Dim loMasterDetailHelper As MasterDetailEngine = Nothing
-        Dim laMaterDetailItems As MasterDetails(Of Object, Object)()
+        Dim laMasterDetailItems As MasterDetails(Of Object, Object)()
 
         Dim loResult As New Dictionary(Of H, List(Of D))
         Dim loCommonSelector As CommonSelector = CommonSelector.MasterIfBegins
@@ -163,7 +163,7 @@ Public Class R_Text
                 loMasterDetailHelper.ErrorManager.ErrorMode = ErrorMode.SaveAndContinue
             End If
 
-            laMaterDetailItems = loMasterDetailHelper.ReadFile(pcFileName)
+            laMasterDetailItems = loMasterDetailHelper.ReadFile(pcFileName)
 
             If peErrorMode = R_ErrorMode.LogErrorAndContinue Then
                 ' Errors are saved only after the whole file has been read.
@@ -174,7 +174,7 @@ Public Class R_Text
             ' override Equals and GetHashCode, keys compare by reference and never collide. If it
             ' does override them, two masters with equal values make ToDictionary throw
             ' ArgumentException.
-            loResult = laMaterDetailItems _
+            loResult = laMasterDetailItems _
                             .ToDictionary(Function(x) _ConvertFileDTOObject(Of H)(x.Master),
                                           Function(x) _ConvertFileDTOCollection(Of D)(x.Details).ToList)
 
@@ -215,7 +215,7 @@ Public Class R_Text
         Dim loHeaderFileHelper As DelimitedClassBuilder = Nothing
         Dim loDetailFileHelper As DelimitedClassBuilder = Nothing
         Dim loMasterDetailHelper As MasterDetailEngine = Nothing
-        Dim laMaterDetailItems As MasterDetails(Of Object, Object)()
+        Dim laMasterDetailItems As MasterDetails(Of Object, Object)()
 
         Dim loResult As New Dictionary(Of H, List(Of D))
         Dim loCommonSelector As CommonSelector = CommonSelector.MasterIfBegins
@@ -302,13 +302,13 @@ Public Class R_Text
                 loMasterDetailHelper.ErrorManager.ErrorMode = ErrorMode.SaveAndContinue
             End If
 
-            laMaterDetailItems = loMasterDetailHelper.ReadFile(pcFileName)
+            laMasterDetailItems = loMasterDetailHelper.ReadFile(pcFileName)
 
             If peErrorMode = R_ErrorMode.LogErrorAndContinue Then
                 loMasterDetailHelper.ErrorManager.SaveErrors(pcErrorFile)
             End If
 
-            loResult = laMaterDetailItems _
+            loResult = laMasterDetailItems _
                             .ToDictionary(Function(x) _ConvertFileDTOObject(Of H)(x.Master),
                                           Function(x) _ConvertFileDTOCollection(Of D)(x.Details).ToList)
 
@@ -346,7 +346,7 @@ Public Class R_Text
         Dim loHeaderFileHelper As FixedLengthClassBuilder = Nothing
         Dim loDetailFileHelper As FixedLengthClassBuilder = Nothing
         Dim loMasterDetailHelper As MasterDetailEngine = Nothing
-        Dim laMaterDetailItems As MasterDetails(Of Object, Object)()
+        Dim laMasterDetailItems As MasterDetails(Of Object, Object)()
         Dim loCommonSelector As CommonSelector = CommonSelector.MasterIfBegins
 
         Try
@@ -435,11 +435,11 @@ Public Class R_Text
             End If
 
             ' Runs a read of the shared empty file through the engine before the data is built.
-            ' laMaterDetailItems is reassigned from poList right below.
-            laMaterDetailItems = loMasterDetailHelper.ReadFile(_EMPTY_TEXT)
+            ' laMasterDetailItems is reassigned from poList right below.
+            laMasterDetailItems = loMasterDetailHelper.ReadFile(_EMPTY_TEXT)
 
             'Fill Data
-            laMaterDetailItems = poList _
+            laMasterDetailItems = poList _
                                     .Select(Function(x) New MasterDetails(_ConvertObject(Of H)(x.Key, loHeaderRecordType),
                                                                           _ConvertCollection(Of D)(x.Value, loDetailRecordType).ToArray)) _
                                     .ToArray
@@ -451,7 +451,7 @@ Public Class R_Text
                 loMasterDetailHelper.ErrorManager.ErrorMode = ErrorMode.SaveAndContinue
             End If
 
-            loMasterDetailHelper.WriteFile(pcFileName, laMaterDetailItems)
+            loMasterDetailHelper.WriteFile(pcFileName, laMasterDetailItems)
 
             ' Write errors are saved only after the whole file has been written.
             If peErrorMode = R_ErrorMode.LogErrorAndContinue Then
@@ -492,7 +492,7 @@ Public Class R_Text
         Dim loHeaderFileHelper As DelimitedClassBuilder = Nothing
         Dim loDetailFileHelper As DelimitedClassBuilder = Nothing
         Dim loMasterDetailHelper As MasterDetailEngine = Nothing
-        Dim laMaterDetailItems As MasterDetails(Of Object, Object)()
+        Dim laMasterDetailItems As MasterDetails(Of Object, Object)()
         Dim loCommonSelector As CommonSelector = CommonSelector.MasterIfBegins
 
         Try
@@ -575,7 +575,6 @@ Public Class R_Text
                                             loDetailRecordType,
                                             loCommonSelector,
                                             pcSelector.Trim)
-            loMasterDetailHelper.Encoding = poEncoding
             ' With no encoding given, the output is ASCII, and characters outside it become "?".
             If poEncoding Is Nothing Then poEncoding = Encoding.ASCII
             loMasterDetailHelper.Encoding = poEncoding
@@ -589,10 +588,10 @@ Public Class R_Text
                 streamW.Close()
             End If
 
-            laMaterDetailItems = loMasterDetailHelper.ReadFile(_EMPTY_TEXT)
+            laMasterDetailItems = loMasterDetailHelper.ReadFile(_EMPTY_TEXT)
 
             'Fill Data
-            laMaterDetailItems = poList _
+            laMasterDetailItems = poList _
                                     .Select(Function(x) New MasterDetails(_ConvertObject(Of H)(x.Key, loHeaderRecordType),
                                                                           _ConvertCollection(Of D)(x.Value, loDetailRecordType).ToArray)) _
                                     .ToArray
@@ -602,7 +601,7 @@ Public Class R_Text
                 loMasterDetailHelper.ErrorManager.ErrorMode = ErrorMode.SaveAndContinue
             End If
 
-            loMasterDetailHelper.WriteFile(pcFileName, laMaterDetailItems)
+            loMasterDetailHelper.WriteFile(pcFileName, laMasterDetailItems)
 
             If peErrorMode = R_ErrorMode.LogErrorAndContinue Then
                 loMasterDetailHelper.ErrorManager.SaveErrors(pcErrorFile)
@@ -626,12 +625,12 @@ Public Class R_Text
     ''' DBNull into a typed field, is swallowed and leaves the field at its default.
     ''' </summary>
     Private Shared Function _ConvertCollection(ByVal poTable As DataTable,
-                                               ByVal loType As Type) As IList(Of Object)
+                                               ByVal poType As Type) As IList(Of Object)
         Dim loResult As IList(Of Object) = New List(Of Object)
 
         Dim loEntity As Object
         For Each loRow As DataRow In poTable.Rows
-            loEntity = Activator.CreateInstance(loType)
+            loEntity = Activator.CreateInstance(poType)
 
             For Each loColumn As DataColumn In loRow.Table.Columns
                 Try
@@ -646,13 +645,6 @@ Public Class R_Text
         Next
 
         Return loResult
-    End Function
-
-    ''' <summary>
-    ''' Returns Nothing for a reference type, or the zero default for a value type.
-    ''' </summary>
-    Private Shared Function _GetDefault(Of T)() As T
-        Return Nothing
     End Function
 
     ''' <summary>
@@ -676,7 +668,7 @@ Public Class R_Text
     ''' constructor.
     ''' </summary>
     Private Shared Function _ConvertFileDTOObject(Of T)(ByVal poObject As Object) As T
-        Dim loResult As T = _GetDefault(Of T)()
+        Dim loResult As T
         Dim loType As Type = poObject.GetType
         Dim loFields As FieldInfo() = loType.GetFields()
 
@@ -733,8 +725,7 @@ Public Class R_Text
     ''' </summary>
     Private Shared Function _ConvertCollection(Of F)(ByVal poList As IList(Of F),
                                                      ByVal poType As Type) As IList(Of Object)
-        Dim loResult As IList(Of Object) = New List(Of Object)
-        loResult = poList.Select(Function(x) _ConvertObject(Of F)(x, poType)) _
+        Dim loResult As IList(Of Object) = poList.Select(Function(x) _ConvertObject(Of F)(x, poType)) _
             .ToList
 
         Return loResult
@@ -964,7 +955,7 @@ Public Class R_Text
                                     Optional ByVal peErrorMode As R_ErrorMode = R_ErrorMode.ThrowException,
                                     Optional ByVal poEncoding As Encoding = Nothing)
         Dim loEx As New R_Exception
-        Dim poFileHelper As FixedLengthClassBuilder = Nothing
+        Dim loFileHelper As FixedLengthClassBuilder = Nothing
         Dim loFileHelperEngine As FileHelperEngine = Nothing
         Dim laItems As IList(Of Object)
 
@@ -992,8 +983,8 @@ Public Class R_Text
             'Order the Parameter fields
             poFixedLengthFields = poFixedLengthFields.OrderBy(Function(x) x.Order).ToList
 
-            poFileHelper = New FixedLengthClassBuilder(poTable.TableName.Trim)
-            With poFileHelper
+            loFileHelper = New FixedLengthClassBuilder(poTable.TableName.Trim)
+            With loFileHelper
                 For Each loFieldParam In poFixedLengthFields
                     With .AddField(loFieldParam.FieldName, loFieldParam.FieldLength, loFieldParam.FieldType)
                         .TrimMode = TrimMode.Both
@@ -1018,7 +1009,7 @@ Public Class R_Text
                 .IgnoreEmptyLines = True
             End With
 
-            loFileHelperEngine = New FileHelperEngine(poFileHelper.CreateRecordClass)
+            loFileHelperEngine = New FileHelperEngine(loFileHelper.CreateRecordClass)
             If poEncoding Is Nothing Then poEncoding = Encoding.ASCII
             loFileHelperEngine.Encoding = poEncoding
 
@@ -1054,7 +1045,7 @@ Public Class R_Text
         Catch ex As Exception
             loEx.Add(ex)
         Finally
-            If poFileHelper IsNot Nothing Then poFileHelper = Nothing
+            If loFileHelper IsNot Nothing Then loFileHelper = Nothing
             If loFileHelperEngine IsNot Nothing Then loFileHelperEngine = Nothing
         End Try
         loEx.ThrowExceptionIfErrors()
@@ -1072,7 +1063,7 @@ Public Class R_Text
                                     Optional ByVal peErrorMode As R_ErrorMode = R_ErrorMode.ThrowException,
                                     Optional ByVal poEncoding As Encoding = Nothing)
         Dim loEx As New R_Exception
-        Dim poFileHelper As FixedLengthClassBuilder = Nothing
+        Dim loFileHelper As FixedLengthClassBuilder = Nothing
         Dim loFileHelperEngine As FileHelperEngine = Nothing
         Dim laItems As IList(Of Object)
 
@@ -1100,8 +1091,8 @@ Public Class R_Text
             'Order the Parameter fields
             poFixedLengthFields = poFixedLengthFields.OrderBy(Function(x) x.Order).ToList
 
-            poFileHelper = New FixedLengthClassBuilder(GetType(E).Name.Trim)
-            With poFileHelper
+            loFileHelper = New FixedLengthClassBuilder(GetType(E).Name.Trim)
+            With loFileHelper
                 For Each loFieldParam In poFixedLengthFields
                     With .AddField(loFieldParam.FieldName, loFieldParam.FieldLength, loFieldParam.FieldType)
                         .TrimMode = TrimMode.Both
@@ -1126,7 +1117,7 @@ Public Class R_Text
 
             ' The UTF8 passed here is replaced on the next lines by poEncoding, or by ASCII when
             ' poEncoding is Nothing.
-            loFileHelperEngine = New FileHelperEngine(poFileHelper.CreateRecordClass, Encoding.UTF8)
+            loFileHelperEngine = New FileHelperEngine(loFileHelper.CreateRecordClass, Encoding.UTF8)
             If poEncoding Is Nothing Then poEncoding = Encoding.ASCII
             loFileHelperEngine.Encoding = poEncoding
 
@@ -1158,7 +1149,7 @@ Public Class R_Text
         Catch ex As Exception
             loEx.Add(ex)
         Finally
-            If poFileHelper IsNot Nothing Then poFileHelper = Nothing
+            If loFileHelper IsNot Nothing Then loFileHelper = Nothing
             If loFileHelperEngine IsNot Nothing Then loFileHelperEngine = Nothing
         End Try
         loEx.ThrowExceptionIfErrors()
@@ -1191,7 +1182,7 @@ Public Class R_Text
         ' Writes the rows of poTable as delimited lines. Each column is matched to a field by
         ' name, with an optional header line of field names.
         Dim loEx As New R_Exception
-        Dim poFileHelper As DelimitedClassBuilder = Nothing
+        Dim loFileHelper As DelimitedClassBuilder = Nothing
         Dim loFileHelperEngine As FileHelperEngine = Nothing
         Dim laItems As IList(Of Object)
 
@@ -1220,9 +1211,9 @@ Public Class R_Text
             'Order the Parameter fields
             poDelimiteFields = poDelimiteFields.OrderBy(Function(x) x.Order).ToList
 
-            poFileHelper = New DelimitedClassBuilder(poTable.TableName.Trim,
+            loFileHelper = New DelimitedClassBuilder(poTable.TableName.Trim,
                                                      pcDelimiter)
-            With poFileHelper
+            With loFileHelper
                 For Each loFieldParam In poDelimiteFields
                     With .AddField(loFieldParam.FieldName,
                                    loFieldParam.FieldType)
@@ -1252,7 +1243,7 @@ Public Class R_Text
                 .IgnoreEmptyLines = True
             End With
 
-            loFileHelperEngine = New FileHelperEngine(poFileHelper.CreateRecordClass)
+            loFileHelperEngine = New FileHelperEngine(loFileHelper.CreateRecordClass)
             If poEncoding Is Nothing Then poEncoding = Encoding.ASCII
             loFileHelperEngine.Encoding = poEncoding
 
@@ -1286,7 +1277,7 @@ Public Class R_Text
         Catch ex As Exception
             loEx.Add(ex)
         Finally
-            If poFileHelper IsNot Nothing Then poFileHelper = Nothing
+            If loFileHelper IsNot Nothing Then loFileHelper = Nothing
             If loFileHelperEngine IsNot Nothing Then loFileHelperEngine = Nothing
         End Try
         loEx.ThrowExceptionIfErrors()
@@ -1306,7 +1297,7 @@ Public Class R_Text
                                           Optional ByVal peErrorMode As R_ErrorMode = R_ErrorMode.ThrowException,
                                           Optional ByVal poEncoding As Encoding = Nothing)
         Dim loEx As New R_Exception
-        Dim poFileHelper As DelimitedClassBuilder = Nothing
+        Dim loFileHelper As DelimitedClassBuilder = Nothing
         Dim loFileHelperEngine As FileHelperEngine = Nothing
         Dim laItems As IList(Of Object)
 
@@ -1334,9 +1325,9 @@ Public Class R_Text
             'Order the Parameter fields
             poDelimiteFields = poDelimiteFields.OrderBy(Function(x) x.Order).ToList
 
-            poFileHelper = New DelimitedClassBuilder(GetType(E).Name.Trim,
+            loFileHelper = New DelimitedClassBuilder(GetType(E).Name.Trim,
                                                      pcDelimiter)
-            With poFileHelper
+            With loFileHelper
                 For Each loFieldParam In poDelimiteFields
                     With .AddField(loFieldParam.FieldName,
                                    loFieldParam.FieldType)
@@ -1365,7 +1356,7 @@ Public Class R_Text
                 .IgnoreEmptyLines = True
             End With
 
-            loFileHelperEngine = New FileHelperEngine(poFileHelper.CreateRecordClass)
+            loFileHelperEngine = New FileHelperEngine(loFileHelper.CreateRecordClass)
             If poEncoding Is Nothing Then poEncoding = Encoding.ASCII
             loFileHelperEngine.Encoding = poEncoding
 
@@ -1399,7 +1390,7 @@ Public Class R_Text
         Catch ex As Exception
             loEx.Add(ex)
         Finally
-            If poFileHelper IsNot Nothing Then poFileHelper = Nothing
+            If loFileHelper IsNot Nothing Then loFileHelper = Nothing
             If loFileHelperEngine IsNot Nothing Then loFileHelperEngine = Nothing
         End Try
         loEx.ThrowExceptionIfErrors()
